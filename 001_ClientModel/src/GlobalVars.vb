@@ -43,7 +43,91 @@ Module GlobalVars
         Dim Index As String
         ' Parameter subindex (hexa)
         Dim SubIndex As String
+        ' Fields of the dictionary's SubIndex element, as written there
+        Dim ParameterName As String
+        Dim PDOMapping As String
+        Dim Group As String
+        Dim SubGroup As String
+        Dim ObjectType As String
+        ' CANopen type code, such as "0x0007"
+        Dim DataType As String
+        Dim ObjFlags As String
+        Dim SaveType As String
+        Dim ModifyFlags As String
+        Dim ChangeType As String
+        Dim LowLimit As String
+        Dim HighLimit As String
+        Dim Unit As String
     End Structure
+
+    ' CANopen data type codes, under their dictionary names and their size names
+    Public Enum DataTypes As Short
+        Integer8 = 2
+        Integer16 = 3
+        Integer32 = 4
+        Unsigned8 = 5
+        Unsigned16 = 6
+        Unsigned32 = 7
+        VisibleString = 9
+        OctetString = 10
+        ByteCode = 2
+        WordCode = 3
+        DwordCode = 4
+        UByteCode = 5
+        UWordCode = 6
+        UDwordCode = 7
+        StringAsciiCode = 9
+        StringHostCode = 10
+    End Enum
+
+    ' Server status codes, apart from the SDO abort codes that Fct_ReadPort and Fct_WritePort
+    ' may answer instead
+    Public Enum ServerReturnCode As UInteger
+        ServerOk = 0
+        ServerBusy = 1
+        ServerError = 2
+        ServerWarning = 3
+        ServerComError = 4
+        ServerDatasNotValid = 5
+        ClosingServer = 6
+        AbortDeviceNotResponding = 7
+        AbortErrorCreatingChannel = 8
+        AbortErrorLoadingFirmWare = 9
+        AbortErrorLoadingLibrary = 10
+        AbortFctNotImplemented = 11
+        AbortMaxDevicesReached = 12
+        AbortMaxLibrariesReached = 13
+        AbortReadingTwiceError = 14
+        AbortSequenceTimeOut = 15
+    End Enum
+
+    ' Link state, as the communication dialog sets it
+    Public Enum CommPeripheralStateEnum As Short
+        CommPeripheral_Failed = -1
+        CommPeripheral_Stopped = 0
+        CommPeripheral_Started = 1
+    End Enum
+
+    ' Link of the drive server, as last read from it
+    Public CommConfig As CommConfigStruct
+    ' Objects of the loaded dictionary
+    Public ObjectList() As ParamStruct
+
+    ' Connection with the drive server
+    Public myChannelFactory As DuplexChannelFactory(Of IDriveService)
+    Public myService As IDriveService
+    Public MyClientNumber As Integer
+    Public ConnectedOnServer As Boolean
+    Public DriveServerStarted As Boolean
+    Public DriveConnected As Boolean
+    Public DriveServerFeatures As String
+    ' Last status answered by the drive server
+    Public ReturnCode As ServerReturnCode
+
+    ' Values of the drive server's installation, read from the registry
+    Public DriveServerNameKey As String
+    Public DriveServerPathKey As String
+    Public DictionariesPathKey As String
 
     ' Callback class
     Friend Callbackservice As New InstanceContext(New CbCallbackClass)
