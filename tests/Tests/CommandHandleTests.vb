@@ -51,13 +51,13 @@ Public Class CommandHandleTests
         Assert.Equal("01-02-03", Write(DataTypes.UByteCode, New Byte() {1, 2, 3}))
     End Sub
 
-    ' The drive reports Version; the dictionaries folder holds Files
+    ' The drive reports Version; the dictionaries folder holds Files. An "80" version's low field
+    ' would lie past its eight digits: the search ends in its error.
     <Theory>
     <InlineData(&H1020003, "0x01020003.xml 0x01020002.xml", "0x01020003.xml")>
     <InlineData(&H1020004, "0x01020003.xml", "")>
     <InlineData(&H8010007, "0x08010005.xml 0x08010003.xml 0x08010008.xml", "0x08010005.xml")>
     <InlineData(&H8010002, "0x08010005.xml 0x08000001.xml", "")>
-    ' An "80" version's low field would lie past its eight digits: the search ends in its error
     <InlineData(&H8F68002, "0x08F68002.xml 0x08F60002.xml", "")>
     Public Sub DictionarySearchFindsTheCompatibleFile(ByVal Version As Integer, ByVal Files As String, ByVal Expected As String)
         Dim Form = Client()

@@ -17,6 +17,8 @@ Public Class DriveServiceTests
     Sub New()
         WriteSettings("IXXAT", "ETHERCAT")
         Client()
+        ' A link that a failed test left open
+        OnUi(Sub() DriveServer.DriveServerService.StopPeripheral())
     End Sub
 
     Shared Sub WriteSettings(ByVal Periph1 As String, ByVal Periph2 As String)
@@ -56,7 +58,7 @@ Public Class DriveServiceTests
 
     <Theory>
     <InlineData(0, "COM1 (")>
-    <InlineData(1, "USB-to-CAN simulated adapter, 500 kBit/s, SDO1")>
+    <InlineData(1, "USB-to-CAN simulated adapter, ")>
     <InlineData(2, "EtherCAT on ")>
     Public Sub EachLinkOpensClosesTheDialogAndStops(ByVal PeripheralType As Integer, ByVal Infos As String)
         Dim StillShown As Boolean

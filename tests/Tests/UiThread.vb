@@ -91,10 +91,13 @@ Module UiThread
         Xdotool("mousemove --window " & Id & " " & CInt(Width * X) & " " & CInt(Height * Y) & " click 1")
     End Sub
 
-    ' Answers the dialog that a handler opened: waits until it is shown, then types the keys
-    Public Sub Answer(ByVal Keys As String)
-        WaitFor(Function() Application.OpenForms.Count > 1)
-        Thread.Sleep(500)
-        Xdotool(Keys)
+    ' Answers the dialog that a handler opened, once more forms than Shown are open, with
+    ' xdotool's commands, separated by ";"
+    Public Sub Answer(ByVal Shown As Integer, ByVal Commands As String)
+        WaitFor(Function() Application.OpenForms.Count > Shown)
+        Thread.Sleep(1000)
+        For Each Command As String In Commands.Split(";"c)
+            Xdotool(Command)
+        Next
     End Sub
 End Module
