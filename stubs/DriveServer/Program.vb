@@ -22,7 +22,7 @@ Module Program
         End If
         Application.EnableVisualStyles()
         UiForm = New Form
-        UiForm.CreateControl()
+        ' Invoke needs the window to exist
         Dim Handle = UiForm.Handle
         Using Key As RegistryKey = Registry.Users.OpenSubKey(".Default\Software\DriveServer\Infos")
             SimulatedDrive.Load(Key.GetValue("DictionariesPath"), ReadNodeId())
