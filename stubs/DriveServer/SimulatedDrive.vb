@@ -14,7 +14,7 @@ Module SimulatedDrive
     Public NodeId As Short
     ' Object values by index * 256 + sub-index
     Private ReadOnly Objects As New Dictionary(Of Integer, Byte())
-    ' Files in the drive's memory, by name, in the order written
+    ' Files in the drive's memory, by name
     Private ReadOnly Files As New Dictionary(Of String, Byte())
     ' File named in 5F40 for the transfer under way
     Private FileName As String = ""
@@ -54,8 +54,9 @@ Module SimulatedDrive
     End Function
 
     Public Function Read(ByVal Index As Integer, ByVal SubIndex As Integer, ByRef Data() As Byte) As UInteger
+        Dim Key As Integer = Index * 256 + SubIndex
         SyncLock Objects
-            Select Case Index * 256 + SubIndex
+            Select Case Key
                 Case &H5F40 * 256
                     Data = Latin1.GetBytes(FileName)
                 Case &H5F42 * 256 + 5
@@ -71,16 +72,17 @@ Module SimulatedDrive
                     Listing.Append(Files.Count & " file(s)" & vbCrLf)
                     Data = Latin1.GetBytes(Listing.ToString)
                 Case Else
-                    If Not Objects.ContainsKey(Index * 256 + SubIndex) Then Return AbortObjectDoesNotExist
-                    Data = Objects(Index * 256 + SubIndex)
+                    If Not Objects.ContainsKey(Key) Then Return AbortObjectDoesNotExist
+                    Data = Objects(Key)
             End Select
         End SyncLock
         Return DriveServerService.ServerOk
     End Function
 
     Public Function Write(ByVal Index As Integer, ByVal SubIndex As Integer, ByVal Data() As Byte) As UInteger
+        Dim Key As Integer = Index * 256 + SubIndex
         SyncLock Objects
-            Select Case Index * 256 + SubIndex
+            Select Case Key
                 Case &H5F40 * 256
                     FileName = Latin1.GetString(Data)
                 Case &H5F42 * 256 + 1, &H5F42 * 256 + 2
@@ -94,8 +96,8 @@ Module SimulatedDrive
                     If FileName = "" Then Return AbortCannotTransfer
                     Files(FileName) = Data
                 Case Else
-                    If Not Objects.ContainsKey(Index * 256 + SubIndex) Then Return AbortObjectDoesNotExist
-                    Objects(Index * 256 + SubIndex) = Data
+                    If Not Objects.ContainsKey(Key) Then Return AbortObjectDoesNotExist
+                    Objects(Key) = Data
             End Select
         End SyncLock
         Return DriveServerService.ServerOk
