@@ -888,19 +888,20 @@ Exception:
             If Txt_Data.Text <> "" Then
                 ' Data object not empty
                 Valeur = Replace(Txt_Data.Text, " ", "")
-                ' The field is read as hex by prefixing "&h", using the object's own width. Any
-                ' conversion failure empties the field.
+                ' The field is read as hex in the object's own width, a signed type as two's
+                ' complement (Integer16 "FFFE" gives -2). Any conversion failure, such as text that
+                ' is not hex or is wider than the object, empties the field.
                 Try
                     RetrievedType = CboSelectObject.Tag(CboSelectObject.SelectedIndex).datatype
                     If RetrievedType = "0x0002" Then
                         ' Integer8
-                        Txt_Data.Text = CSByte("&h" & Valeur)
+                        Txt_Data.Text = Convert.ToSByte(Valeur, 16)
                     ElseIf RetrievedType = "0x0003" Then
                         ' Integer16
-                        Txt_Data.Text = CShort("&h" & Valeur)
+                        Txt_Data.Text = Convert.ToInt16(Valeur, 16)
                     ElseIf RetrievedType = "0x0004" Then
                         ' Integer32
-                        Txt_Data.Text = CInt("&h" & Valeur)
+                        Txt_Data.Text = Convert.ToInt32(Valeur, 16)
                     ElseIf RetrievedType = "0x0005" Then
                         ' Unsigned8
                         Txt_Data.Text = CByte("&h" & Valeur)

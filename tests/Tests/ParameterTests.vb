@@ -125,6 +125,18 @@ Public Class ParameterTests
                  Form.Opt_Dec.Checked = True
              End Sub)
         Assert.Equal("32767", OnUi(Function() Form.Txt_Data.Text))
+
+        ' Hexadecimal to decimal reads a signed object as two's complement in its own width; a
+        ' value wider than the object empties the field
+        For Each Row In {New String() {"01", "80", "-128"}, New String() {"02", "FB2E", "-1234"}, New String() {"03", "FFFFFFFE", "-2"}, New String() {"01", "12345", ""}}
+            Pick(Form, "2000", Row(0))
+            OnUi(Sub()
+                     Form.Opt_Hex.Checked = True
+                     Form.Txt_Data.Text = Row(1)
+                     Form.Opt_Dec.Checked = True
+                 End Sub)
+            Assert.Equal(Row(2), OnUi(Function() Form.Txt_Data.Text))
+        Next
     End Sub
 
     <Fact>
