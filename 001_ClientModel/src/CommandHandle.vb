@@ -111,6 +111,7 @@ Module CommandHandle
                         ReadDriveParameter = ServerReturnCode.ServerError
                     Else
                         FrmInterface.DisplayMessage("Parameter reading error for index 0x" & ParamIndex & ", subindex 0x" & ParamSubIndex)
+                        ReadDriveParameter = ServerReturnCode.ServerError
                     End If
                 End If
             End If
@@ -234,6 +235,7 @@ Module CommandHandle
                         WriteDriveParameter = ServerReturnCode.ServerError
                     Else
                         FrmInterface.DisplayMessage("Parameter writing error for index 0x" & ParamIndex & ", subindex 0x" & ParamSubindex)
+                        WriteDriveParameter = ServerReturnCode.ServerError
                     End If
                 Else
                     WriteDriveParameter = ServerReturnCode.ServerOk

@@ -419,8 +419,8 @@ Public Class FrmInterface
         ' Displays the result
         '====================
 
-        ' If array -> nothing displayed
-        If IsArray(Data) Then
+        ' If array, or no value after a failed read -> nothing displayed
+        If IsArray(Data) Or IsNothing(Data) Then
             Txt_Data.Text = ""
             Exit Sub
         End If
@@ -568,8 +568,8 @@ Public Class FrmInterface
             End If
         ElseIf MiddleVersion = "80" Then
             ' Structure change -> the 3th field of the version indicates the new modification index)
-            ModifVersion = Mid(DictionnaryVersion, 7, 2)
-            Dim LowVersion As String = Mid(DictionnaryVersion, 9, 2)
+            ModifVersion = Mid(DictionnaryVersion, 5, 2)
+            Dim LowVersion As String = Mid(DictionnaryVersion, 7, 2)
             VersionCentieme = CInt("&h" & LowVersion)
             For Compteur = VersionCentieme To 0 Step -1
                 ' Verifies if the dictionnary exists in the dictionnaries folder
@@ -578,7 +578,7 @@ Public Class FrmInterface
                 End If
                 ' The counter is padded to two hex digits after the main version and ModifVersion.
                 ' Example: 10 becomes "0A". The first file found in the downward scan wins.
-                DictionaryPossibleFileName = "0x" & DictionnaryMainVersion & ModifVersion & StrDup(2 - Len(Hex(Compteur)), "0") & Hex(Compteur) & ".xml" ' Format : 0x08F60002.xml
+                DictionaryPossibleFileName = "0x" & DictionnaryMainVersion & ModifVersion & StrDup(2 - Len(Hex(Compteur)), "0") & Hex(Compteur) & ".xml" ' Format : 0x08F68002.xml
                 If My.Computer.FileSystem.FileExists(DictionariesPathKey & "\" & DictionaryPossibleFileName) = True Then
                     ' File name found -> returns dictionary file name
                     Return DictionariesPathKey & "\" & DictionaryPossibleFileName
@@ -1007,8 +1007,10 @@ Exception:
         Do
             ' Each line of the file system text is "name size", and the lines end with CrLf. The
             ' line containing "file(s)" ends the list. Example: "A.TXT 120" CrLf "B.BIN 64" CrLf
-            ' "2 file(s)" gives nodes A.TXT tagged "120" and B.BIN tagged "64".
+            ' "2 file(s)" gives nodes A.TXT tagged "120" and B.BIN tagged "64". A last line with no
+            ' CrLf ends at the end of the text.
             SpacePosition = InStr(CrLfPosition, FileSizeString, vbCrLf)
+            If SpacePosition = 0 Then SpacePosition = Len(FileSizeString) + 1
             If SpacePosition > CrLfPosition Then
                 FileSize = Mid(FileSizeString, CrLfPosition, SpacePosition - CrLfPosition)
             End If
@@ -1536,7 +1538,7 @@ ExceptionError:
         '-------------------------------------------------
         myService.Sub_ReadCommConfig(CommConfig.PeripheralType, CommConfig.PeripheralInfos, CommConfig.PeripheralState)
 
-        ' Only this button and Btn_ConfigCom refresh CommConfig.PeripheralState.
+        ' Only this button, Btn_ConfigCom and Btn_StopPeripheral refresh CommConfig.PeripheralState.
         Select Case CommConfig.PeripheralState
             Case CommPeripheralStateEnum.CommPeripheral_Started
                 DisplayMessage("The following peripheral has been started: " & CommConfig.PeripheralInfos)
@@ -1607,6 +1609,7 @@ ExceptionError:
         'Stops the peripheral
         '--------------------
         myService.Sub_StopPeripheral()
+        CommConfig.PeripheralState = CommPeripheralStateEnum.CommPeripheral_Stopped
 
         DisplayMessage("The communication peripheral has been stopped!")
 

@@ -39,6 +39,20 @@ Public Class CommandHandleTests
     End Sub
 
     <Fact>
+    Public Sub ServerErrorsAreReportedAsErrors()
+        Dim Server As New ScriptedDriveService, Value As Object = Nothing
+        Dim Read, Written As ServerReturnCode
+        Server.Reply(ServerReturnCode.ServerError, New Byte() {})
+        Server.WriteStatus = ServerReturnCode.ServerError
+        Server.Serve(Sub()
+                         Read = OnUi(Function() CommandHandle.ReadDriveParameter(1, "2000", "0", DataTypes.ByteCode, Value))
+                         Written = OnUi(Function() CommandHandle.WriteDriveParameter(1, "2000", "0", DataTypes.ByteCode, 1))
+                     End Sub)
+        Assert.Equal(ServerReturnCode.ServerError, Read)
+        Assert.Equal(ServerReturnCode.ServerError, Written)
+    End Sub
+
+    <Fact>
     Public Sub ValuesConvertToBytesLowFirst()
         Assert.Equal("C8", Write(DataTypes.ByteCode, -56))
         Assert.Equal("FF", Write(DataTypes.UByteCode, -1))
@@ -51,14 +65,14 @@ Public Class CommandHandleTests
         Assert.Equal("01-02-03", Write(DataTypes.UByteCode, New Byte() {1, 2, 3}))
     End Sub
 
-    ' The drive reports Version; the dictionaries folder holds Files. An "80" version's low field
-    ' would lie past its eight digits: the search ends in its error.
+    ' The drive reports Version; the dictionaries folder holds Files. An "80" version scans only
+    ' its last two digits.
     <Theory>
     <InlineData(&H1020003, "0x01020003.xml 0x01020002.xml", "0x01020003.xml")>
     <InlineData(&H1020004, "0x01020003.xml", "")>
     <InlineData(&H8010007, "0x08010005.xml 0x08010003.xml 0x08010008.xml", "0x08010005.xml")>
     <InlineData(&H8010002, "0x08010005.xml 0x08000001.xml", "")>
-    <InlineData(&H8F68002, "0x08F68002.xml 0x08F60002.xml", "")>
+    <InlineData(&H8F68003, "0x08F68004.xml 0x08F68001.xml 0x08F60003.xml", "0x08F68001.xml")>
     Public Sub DictionarySearchFindsTheCompatibleFile(ByVal Version As Integer, ByVal Files As String, ByVal Expected As String)
         Dim Form = Client()
         Dim Folder As String = Path.Combine(Path.GetTempPath(), "DictionarySearchTests")
@@ -97,6 +111,7 @@ Public Class CommandHandleTests
     ' The listing read from 5F4A, after a failed first read where Failed
     <Theory>
     <InlineData("A.TXT 120|B.BIN 64|2 file(s)|", False, "A.TXT=120 B.BIN=64")>
+    <InlineData("A.TXT 120|B.BIN 64|2 file(s)", False, "A.TXT=120 B.BIN=64")>
     <InlineData("0 file(s)|", False, "")>
     <InlineData("C.DAT 5|1 file(s)|", True, "C.DAT=5")>
     Public Sub FileListShowsOneNodePerFile(ByVal Listing As String, ByVal Failed As Boolean, ByVal Expected As String)

@@ -150,6 +150,10 @@ Public Class ParameterTests
              End Sub)
         Click(Form.Btn_Read)
         Assert.EndsWith("Abort message: Object does not exist in the object dictionary", OnUi(Function() Form.Txt_Messages.Text))
+        ' In hexadecimal too, the field stays empty
+        OnUi(Sub() Form.Opt_Hex.Checked = True)
+        Click(Form.Btn_Read)
+        Assert.Equal("", OnUi(Function() Form.Txt_Data.Text))
     End Sub
 
     <Fact>
