@@ -18,6 +18,9 @@ Public NotInheritable Class ComConfig
     As System.Text.StringBuilder, ByVal nSize As Integer, ByVal lpFileName _
     As String) As Integer
 
+    ' Text of the tip that ttEcNic shows for the hovered interface, which its Popup measures
+    Private EcNicTipText As String = ""
+
     '--------------------------------------------------------------
     '-- Function IsEthercatAutorized
     '-- Retour bool : true si moteur
@@ -169,10 +172,11 @@ Public NotInheritable Class ComConfig
                 If CommunicationConfig.PeripheralState = 1 Then Call Btn_Close_Click(Nothing, New System.EventArgs)
 
             Catch
+                ' A link that opened stays open, so it can still be stopped, when only the XML save
+                ' failed. Any other exception in connect or lock is reported as a failure.
+                If CommunicationConfig.PeripheralState = 1 Then Exit Try
                 DeverrouillerInterface()
                 CommunicationConfig.PeripheralInfos = ""
-                ' Any exception in connect, lock or XML save lands here, so a save failure is
-                ' reported the same way as a connect failure.
                 CommunicationConfig.PeripheralState = -1
                 CommunicationConfig.PeripheralType = -1
             End Try
@@ -755,6 +759,7 @@ Public NotInheritable Class ComConfig
                     If Control.MouseButtons = 0 Then
                         ' e.Bounds.Y is measured inside the drop-down list, which opens below the
                         ' box. Adding the box height lines the tip up with the hovered row.
+                        EcNicTipText = myTiptext
                         ttEcNic.Show(myTiptext, CboSelectEthercatInterface, New Point(0, e.Bounds.Y + CboSelectEthercatInterface.Height))
                     End If
                 Else
@@ -786,7 +791,7 @@ Public NotInheritable Class ComConfig
     '----------------------------------------------------------------------
     Private Sub ttEcNic_Draw(ByVal sender As Object, ByVal e As System.Windows.Forms.DrawToolTipEventArgs) Handles ttEcNic.Draw
         ' ttEcNic is owner-drawn, so this paints it to look like a highlighted list row.
-        e.Graphics.FillRectangle(New SolidBrush(SystemColors.Highlight), New Rectangle(e.Bounds.Location, e.Bounds.Size))
+        e.Graphics.FillRectangle(SystemBrushes.Highlight, New Rectangle(e.Bounds.Location, e.Bounds.Size))
         e.Graphics.DrawString(e.ToolTipText, e.AssociatedControl.Font, Brushes.White, e.Bounds.Location)
     End Sub
 
@@ -794,9 +799,9 @@ Public NotInheritable Class ComConfig
     '-- methode appellee lorsque le tooltip est créé....
     '----------------------------------------------------------------------
     Private Sub ttEcNic_Popup(ByVal sender As Object, ByVal e As System.Windows.Forms.PopupEventArgs) Handles ttEcNic.Popup
-        ' The tip is sized to the text of the selected item, measured with the associated
-        ' control's font.
-        e.ToolTipSize = MeasureDisplayStr(CboSelectEthercatInterface.SelectedItem, e.AssociatedControl.Font)
+        ' The tip is sized to the text of the hovered item that it shows, measured with the
+        ' associated control's font.
+        e.ToolTipSize = MeasureDisplayStr(EcNicTipText, e.AssociatedControl.Font)
     End Sub
 
     '----------------------------------------------------------------------
@@ -827,6 +832,8 @@ Public NotInheritable Class ComConfig
         ' width of CInt(88.4) = 88.
         Dim TextSize As New Size(rect.Right + 1, MeasureBanner.Height)
 
+        lastregions(0).Dispose()
+        fmt.Dispose()
         objGraphics.Dispose()
         objBitmap.Dispose()
 

@@ -120,6 +120,30 @@ Public Class DriveServiceTests
         Assert.Contains(" eth0 ", GlobalProc.Translate(LangueCourante, "ComConfig", "Interface", 19, "eth0", "", "", ""))
     End Sub
 
+    ' A hovered interface name wider than the box shows whole in a tip sized to that name, not to
+    ' the chosen one
+    <Fact>
+    Public Sub InterfaceTipIsSizedToTheHoveredName()
+        Dim TipWidth, BoxWidth As Integer
+        ShowDialog(Sub()
+                       Choose(2)
+                       Dim Box = Dialog.CboSelectEthercatInterface
+                       AddHandler Dialog.ttEcNic.Popup, Sub(sender, e) TipWidth = e.ToolTipSize.Width
+                       Box.Items.Insert(0, New String("W"c, 40))
+                       Box.SelectedIndex = 1
+                       Box.DroppedDown = True
+                       BoxWidth = Box.Width
+                       Dim Row As Point = Box.PointToScreen(New Point(Box.Width \ 2, Box.Height + Box.ItemHeight \ 2))
+                       Xdotool("mousemove " & Row.X & " " & Row.Y & " mousemove " & Row.X + 1 & " " & Row.Y)
+                       Dim Limit As Date = Now.AddSeconds(5)
+                       Do Until TipWidth > 0 Or Now > Limit
+                           Application.DoEvents()
+                       Loop
+                       Box.DroppedDown = False
+                   End Sub)
+        Assert.True(TipWidth > BoxWidth, TipWidth & " within " & BoxWidth)
+    End Sub
+
     <Fact>
     Public Sub LinkThatCannotOpenFailsAndUnlocks()
         Dim Unlocked, StillShown As Boolean
