@@ -103,40 +103,30 @@ Public Class ParameterTests
         Assert.Equal("Axis " & Index, WriteAndReadBack(Form, "Axis " & Index))
     End Sub
 
+    ' Picks the object, types Text in one base and switches to the other; answers the field
+    Shared Function Switched(ByVal Form As ClientModel.FrmInterface, ByVal Index As String, ByVal SubIndex As String, ByVal Text As String, ByVal ToHex As Boolean) As String
+        Pick(Form, Index, SubIndex)
+        OnUi(Sub()
+                 If ToHex Then Form.Opt_Dec.Checked = True Else Form.Opt_Hex.Checked = True
+                 Form.Txt_Data.Text = Text
+                 If ToHex Then Form.Opt_Hex.Checked = True Else Form.Opt_Dec.Checked = True
+             End Sub)
+        Return OnUi(Function() Form.Txt_Data.Text)
+    End Function
+
     <Fact>
     Public Sub SwitchingConvertsInTheObjectsWidth()
         Dim Form = Node()
-        Pick(Form, "2001", "02")
-        OnUi(Sub()
-                 Form.Opt_Dec.Checked = True
-                 Form.Txt_Data.Text = "65534"
-                 Form.Opt_Hex.Checked = True
-             End Sub)
-        Assert.Equal("FFFE", OnUi(Function() Form.Txt_Data.Text))
-        Pick(Form, "2000", "02")
-        OnUi(Sub()
-                 Form.Opt_Dec.Checked = True
-                 Form.Txt_Data.Text = "-2"
-                 Form.Opt_Hex.Checked = True
-             End Sub)
-        Assert.Equal("FFFE", OnUi(Function() Form.Txt_Data.Text))
-        OnUi(Sub()
-                 Form.Txt_Data.Text = "7FFF"
-                 Form.Opt_Dec.Checked = True
-             End Sub)
-        Assert.Equal("32767", OnUi(Function() Form.Txt_Data.Text))
+        Assert.Equal("FFFE", Switched(Form, "2001", "02", "65534", True))
+        Assert.Equal("FFFE", Switched(Form, "2000", "02", "-2", True))
+        Assert.Equal("32767", Switched(Form, "2000", "02", "7FFF", False))
 
         ' Hexadecimal to decimal reads a signed object as two's complement in its own width; a
         ' value wider than the object empties the field
-        For Each Row In {New String() {"01", "80", "-128"}, New String() {"02", "FB2E", "-1234"}, New String() {"03", "FFFFFFFE", "-2"}, New String() {"01", "12345", ""}}
-            Pick(Form, "2000", Row(0))
-            OnUi(Sub()
-                     Form.Opt_Hex.Checked = True
-                     Form.Txt_Data.Text = Row(1)
-                     Form.Opt_Dec.Checked = True
-                 End Sub)
-            Assert.Equal(Row(2), OnUi(Function() Form.Txt_Data.Text))
-        Next
+        Assert.Equal("-128", Switched(Form, "2000", "01", "80", False))
+        Assert.Equal("-1234", Switched(Form, "2000", "02", "FB2E", False))
+        Assert.Equal("-2", Switched(Form, "2000", "03", "FFFFFFFE", False))
+        Assert.Equal("", Switched(Form, "2000", "01", "12345", False))
     End Sub
 
     <Fact>
