@@ -25,7 +25,7 @@ Module CommandHandle
 
         Try
             ' Send command
-            If CommConfig.PeripheralState = 1 Then
+            If CommConfig.PeripheralState = CommPeripheralStateEnum.CommPeripheral_Started Then
                 ReturnCode = ServerReturnCode.ServerBusy
                 Do While ReturnCode = ServerReturnCode.ServerBusy
                     ' DoEvents lets the form process input between retries, so other handlers,
@@ -102,7 +102,7 @@ Module CommandHandle
                             Next I
                     End Select
                     ReDim VxData(0)
-                    ReadDriveParameter = CType(ReturnCode, GlobalVars.ServerReturnCode)
+                    ReadDriveParameter = ReturnCode
                 Else
                     ' Any code other than busy or error is an abort. It is shown with DisplayAbort
                     ' and reported as ServerError.
@@ -221,7 +221,7 @@ Module CommandHandle
             ' ServerError. It stays ServerBusy when PeripheralState is not 1.
             WriteDriveParameter = ServerReturnCode.ServerBusy
             ' Send command
-            If CommConfig.PeripheralState = 1 Then
+            If CommConfig.PeripheralState = CommPeripheralStateEnum.CommPeripheral_Started Then
                 ReturnCode = ServerReturnCode.ServerBusy
                 ' Retries until the server answers with anything but ServerBusy. Between attempts
                 ' the form keeps handling events.
@@ -240,7 +240,6 @@ Module CommandHandle
                 Else
                     WriteDriveParameter = ServerReturnCode.ServerOk
                 End If
-            Else
             End If
         Catch
             FrmInterface.DisplayMessage("Parameter writing error for index 0x" & ParamIndex & ", subindex 0x" & ParamSubindex)

@@ -15,8 +15,7 @@ Public Class FrmInterface
     Public NbMessages As Double
 
 #Region "Loading the form"
-    Private Sub FrmCommande_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim FieldValue As Object
+    Private Sub FrmInterface_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim MyRegistry As Microsoft.Win32.RegistryKey
         Dim NodeNumber As Integer
 
@@ -28,12 +27,9 @@ Public Class FrmInterface
             ' file path.
             MyRegistry = Microsoft.Win32.Registry.Users.OpenSubKey(".Default\Software\DriveServer\Infos")
 
-            FieldValue = MyRegistry.GetValue("DriveServerName")
-            DriveServerNameKey = FieldValue
-            FieldValue = MyRegistry.GetValue("DriveServerPath")
-            DriveServerPathKey = FieldValue
-            FieldValue = MyRegistry.GetValue("DictionariesPath")
-            DictionariesPathKey = FieldValue
+            DriveServerNameKey = MyRegistry.GetValue("DriveServerName")
+            DriveServerPathKey = MyRegistry.GetValue("DriveServerPath")
+            DictionariesPathKey = MyRegistry.GetValue("DictionariesPath")
 
         Catch ex As Exception
             MsgBox("The drive server is not installed!", MsgBoxStyle.Critical)
@@ -175,7 +171,7 @@ Public Class FrmInterface
     ''' only Btn_StartServer sets.
     ''' </summary>
     Private Sub Btn_ServerConnectDisconnect_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Btn_ServerConnectDisconnect.Click
-        Dim EndpointName As InstanceContext
+        Dim CallbackContext As InstanceContext
         Dim ReturnValue As SByte
         Dim Ex As Exception
 
@@ -189,11 +185,11 @@ Public Class FrmInterface
             '-----------
             Try
                 ' Creates a new duplex TCP channel
-                EndpointName = New InstanceContext(New CbCallbackClass)
+                CallbackContext = New InstanceContext(New CbCallbackClass)
                 ' "NetTcpBinding_IDriveService" must match an endpoint name in the application
                 ' configuration. CbCallbackClass receives the server's callbacks on this duplex
                 ' channel.
-                myChannelFactory = New DuplexChannelFactory(Of DriveInterface.IDriveService)(EndpointName, "NetTcpBinding_IDriveService")
+                myChannelFactory = New DuplexChannelFactory(Of DriveInterface.IDriveService)(CallbackContext, "NetTcpBinding_IDriveService")
 
                 ' Opens the TCP connection
                 myService = myChannelFactory.CreateChannel() ' Creates the connection
@@ -267,10 +263,9 @@ Public Class FrmInterface
     Private Sub Btn_NodeConnectDisconnect_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Btn_NodeConnectDisconnect.Click
         Dim PhysicalAddress As Short
         Dim Index, SubIndex As String
-        Dim ReturnValue As ServerReturnCode
         Dim DataType As DataTypes
         Dim RemoteFirmwareVersion As UInteger
-        Dim RemoteFirmwareVersionString, MainFirmwareVersionString As String
+        Dim RemoteFirmwareVersionString, DictionaryShortFileName As String
         Dim DictionaryFileName As String
         ' IF the client is not connected on the drive server, quit the sub
         If ConnectedOnServer = False Then
@@ -299,11 +294,10 @@ Public Class FrmInterface
             DataType = DataTypes.Unsigned32
             ' 5F80 sub 5 holds the drive dictionary version as Unsigned32. If this read fails,
             ' nothing else happens and the node stays disconnected.
-            ReturnValue = CommandHandle.ReadDriveParameter(PhysicalAddress, Index, SubIndex, DataType, RemoteFirmwareVersion, 1)
-            ReturnCode = ReturnValue
+            ReturnCode = CommandHandle.ReadDriveParameter(PhysicalAddress, Index, SubIndex, DataType, RemoteFirmwareVersion, 1)
             If ReturnCode = ServerReturnCode.ServerOk Then
                 ' Drive firmware version read OK
-                RemoteFirmwareVersionString = Hex(RemoteFirmwareVersion).ToString
+                RemoteFirmwareVersionString = Hex(RemoteFirmwareVersion)
                 ' Hex drops leading zeros, so the value is padded back to 8 digits for the
                 ' dictionary search. Example: &H8010005 gives "8010005", which becomes "08010005".
                 ' A UInteger never needs more than 8 digits.
@@ -314,9 +308,9 @@ Public Class FrmInterface
                 DictionaryFileName = SearchCompatibleDictionary(RemoteFirmwareVersionString)
                 If DictionaryFileName <> "" Then
                     ' A dictonary file is available
-                    MainFirmwareVersionString = Path.GetFileName(DictionaryFileName)
+                    DictionaryShortFileName = Path.GetFileName(DictionaryFileName)
                     Lbl_DictionaryVersion.Text = "Dictionary version: 0x" & RemoteFirmwareVersionString
-                    Lbl_DictionaryFile.Text = "Compatible dictionary file name: " & MainFirmwareVersionString
+                    Lbl_DictionaryFile.Text = "Compatible dictionary file name: " & DictionaryShortFileName
                     ' DriveConnected must be True before FileListRefresh, because FileListRefresh
                     ' exits when the flag is False.
                     DriveConnected = True
@@ -352,7 +346,6 @@ Public Class FrmInterface
 #Region "Read a SDO"
     Private Sub Btn_Read_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Btn_Read.Click
         Dim PhysicalAddress As Short
-        Dim ReturnValue As ServerReturnCode
         Dim DataType As DataTypes
         Dim Data As Object
         Dim RetrievedType As Object
@@ -413,8 +406,7 @@ Public Class FrmInterface
 
         ' Reads the parameter
         PhysicalAddress = Cbo_Node.Text
-        ReturnValue = CommandHandle.ReadDriveParameter(PhysicalAddress, Txt_Index.Text, Txt_SubIndex.Text, DataType, Data, 1)
-        ReturnCode = ReturnValue
+        ReturnCode = CommandHandle.ReadDriveParameter(PhysicalAddress, Txt_Index.Text, Txt_SubIndex.Text, DataType, Data, 1)
 
         ' Displays the result
         '====================
@@ -451,7 +443,6 @@ Public Class FrmInterface
         Dim Data As Object
         Dim RetrievedType As Object
         Dim DataType As DataTypes
-        Dim ReturnValue As ServerReturnCode
 
         ' No connection with the drive server
         '=====================================
@@ -523,8 +514,7 @@ Public Class FrmInterface
             ' so "12 34" becomes &h1234 = 4660. Cbo_Node.Text is converted to Short here, and
             ' non-numeric text lands in the Catch below.
             PhysicalAddress = Cbo_Node.Text
-            ReturnValue = CommandHandle.WriteDriveParameter(PhysicalAddress, Txt_Index.Text, Txt_SubIndex.Text, DataType, Data, 1)
-            ReturnCode = ReturnValue
+            ReturnCode = CommandHandle.WriteDriveParameter(PhysicalAddress, Txt_Index.Text, Txt_SubIndex.Text, DataType, Data, 1)
 
         Catch
             MsgBox("The format of data field is not correct")
@@ -928,17 +918,15 @@ Exception:
     ''' True, so callers must set that flag first.
     ''' </summary>
     Public Sub FileListRefresh()
-        Dim CrLfPosition, StartPosition, CommaPosition As Integer
-        Dim driveStr As String
-        Dim aNode As TreeNode
-        Dim bNode As TreeNode
-        Dim SpacePosition As Integer
-        Dim FileSize As String = ""
-        Dim FileSizeString As String = ""
-        Dim CompteurNodes As Integer = 0
+        Dim LineStart, SpacePosition As Integer
+        Dim FileName As String
+        Dim RootNode As TreeNode
+        Dim FileNode As TreeNode
+        Dim CrLfPosition As Integer
+        Dim FileLine As String = ""
+        Dim FileListText As String = ""
         Dim PhysicalAddress As Short
         Dim Index, SubIndex As String
-        Dim ReturnValue As ServerReturnCode
         Dim DataType As DataTypes
         Dim Data As Object
 
@@ -954,18 +942,17 @@ Exception:
 
         ' Generates list of files
         '------------------------
-        aNode = TreeView1.Nodes.Add("Drive memory")
+        RootNode = TreeView1.Nodes.Add("Drive memory")
 
         ' OCTET STRING = 5F4A
         PhysicalAddress = Cbo_Node.Text
         Index = "5F4A"
         SubIndex = "0"
         DataType = DataTypes.OctetString
-        Data = FileSizeString
-        ReturnValue = CommandHandle.ReadDriveParameter(PhysicalAddress, Index, SubIndex, DataType, Data, 1)
+        Data = FileListText
+        ReturnCode = CommandHandle.ReadDriveParameter(PhysicalAddress, Index, SubIndex, DataType, Data, 1)
         ' The reply text is taken from Data after the call.
-        FileSizeString = Data
-        ReturnCode = ReturnValue
+        FileListText = Data
 
         If ReturnCode <> ServerReturnCode.ServerOk Then
             ' Asks the drive to write the OCTET STRING 5F4A
@@ -979,8 +966,7 @@ Exception:
             SubIndex = "3"
             DataType = DataTypes.Integer32
             Data = 0
-            ReturnValue = CommandHandle.WriteDriveParameter(PhysicalAddress, Index, SubIndex, DataType, Data, 1)
-            ReturnCode = ReturnValue
+            ReturnCode = CommandHandle.WriteDriveParameter(PhysicalAddress, Index, SubIndex, DataType, Data, 1)
 
             If ReturnCode <> ServerReturnCode.ServerOk Then
                 Exit Sub
@@ -992,47 +978,44 @@ Exception:
             Index = "5F4A"
             SubIndex = "0"
             DataType = DataTypes.OctetString
-            Data = FileSizeString
-            ReturnValue = CommandHandle.ReadDriveParameter(PhysicalAddress, Index, SubIndex, DataType, Data, 1)
-            FileSizeString = Data
-            ReturnCode = ReturnValue
+            Data = FileListText
+            ReturnCode = CommandHandle.ReadDriveParameter(PhysicalAddress, Index, SubIndex, DataType, Data, 1)
+            FileListText = Data
             If ReturnCode <> ServerReturnCode.ServerOk Then
                 Exit Sub
             End If
         End If
 
 
-        CrLfPosition = 1
-        StartPosition = 0
+        LineStart = 1
         Do
             ' Each line of the file system text is "name size", and the lines end with CrLf. The
             ' line containing "file(s)" ends the list. Example: "A.TXT 120" CrLf "B.BIN 64" CrLf
             ' "2 file(s)" gives nodes A.TXT tagged "120" and B.BIN tagged "64". A last line with no
             ' CrLf ends at the end of the text.
-            SpacePosition = InStr(CrLfPosition, FileSizeString, vbCrLf)
-            If SpacePosition = 0 Then SpacePosition = Len(FileSizeString) + 1
-            If SpacePosition > CrLfPosition Then
-                FileSize = Mid(FileSizeString, CrLfPosition, SpacePosition - CrLfPosition)
+            CrLfPosition = InStr(LineStart, FileListText, vbCrLf)
+            If CrLfPosition = 0 Then CrLfPosition = Len(FileListText) + 1
+            If CrLfPosition > LineStart Then
+                FileLine = Mid(FileListText, LineStart, CrLfPosition - LineStart)
             End If
 
-            If InStr(1, FileSize, "file(s)") <> 0 Then
+            If InStr(1, FileLine, "file(s)") <> 0 Then
                 ' End of file
                 Exit Do
             Else
                 ' The split is at the first space, so a file name containing a space would be cut
                 ' there. Everything after that space becomes the size text.
-                CommaPosition = InStr(1, FileSize, " ")
-                driveStr = Mid(FileSize, 1, CommaPosition - 1)
+                SpacePosition = InStr(1, FileLine, " ")
+                FileName = Mid(FileLine, 1, SpacePosition - 1)
                 ' Adds a new node
-                bNode = aNode.Nodes.Add(driveStr)
-                bNode.Tag = Mid(FileSize, CommaPosition + 1, Len(FileSize) - CommaPosition)
+                FileNode = RootNode.Nodes.Add(FileName)
+                FileNode.Tag = Mid(FileLine, SpacePosition + 1, Len(FileLine) - SpacePosition)
                 ' Adding 2 skips the two characters of CrLf to reach the start of the next line.
-                CrLfPosition = SpacePosition + 2
-                StartPosition = StartPosition + 1
+                LineStart = CrLfPosition + 2
             End If
-        Loop While SpacePosition < Len(FileSizeString)
+        Loop While CrLfPosition < Len(FileListText)
 
-        aNode.Expand()
+        RootNode.Expand()
         Exit Sub
 
     End Sub
@@ -1066,7 +1049,6 @@ Exception:
         Dim FileData(0) As Byte
         Dim PhysicalAddress As Short
         Dim Index, SubIndex As String
-        Dim ReturnValue As ServerReturnCode
         Dim DataType As DataTypes
         Dim Data As Object
 
@@ -1094,9 +1076,8 @@ Exception:
         SubIndex = "0"
         DataType = DataTypes.OctetString
         Data = Txt_FileName.Text
-        ReturnValue = CommandHandle.WriteDriveParameter(PhysicalAddress, Index, SubIndex, DataType, Data, 1)
+        ReturnCode = CommandHandle.WriteDriveParameter(PhysicalAddress, Index, SubIndex, DataType, Data, 1)
         Txt_FileName.Text = Data
-        ReturnCode = ReturnValue
         If ReturnCode <> ServerReturnCode.ServerOk Then
             GoTo ExceptionError
         End If
@@ -1109,8 +1090,7 @@ Exception:
         DataType = DataTypes.Integer32
         ' Val turns the size text from the list into a number. Empty text gives 0.
         Data = Val(Txt_FileSize.Text)
-        ReturnValue = CommandHandle.WriteDriveParameter(PhysicalAddress, Index, SubIndex, DataType, Data, 1)
-        ReturnCode = ReturnValue
+        ReturnCode = CommandHandle.WriteDriveParameter(PhysicalAddress, Index, SubIndex, DataType, Data, 1)
 
         If ReturnCode <> ServerReturnCode.ServerOk Then
             GoTo ExceptionError
@@ -1123,9 +1103,8 @@ Exception:
         SubIndex = "0"
         DataType = DataTypes.Unsigned8
         Data = FileData
-        ReturnValue = CommandHandle.ReadDriveParameter(PhysicalAddress, Index, SubIndex, DataType, Data, 1)
+        ReturnCode = CommandHandle.ReadDriveParameter(PhysicalAddress, Index, SubIndex, DataType, Data, 1)
         FileData = Data
-        ReturnCode = ReturnValue
 
         If ReturnCode <> ServerReturnCode.ServerOk Then
             GoTo ExceptionError
@@ -1159,8 +1138,7 @@ Exception:
         SubIndex = "3"
         DataType = DataTypes.Integer32
         Data = 0
-        ReturnValue = CommandHandle.WriteDriveParameter(PhysicalAddress, Index, SubIndex, DataType, Data, 1)
-        ReturnCode = ReturnValue
+        ReturnCode = CommandHandle.WriteDriveParameter(PhysicalAddress, Index, SubIndex, DataType, Data, 1)
         If ReturnCode <> ServerReturnCode.ServerOk Then
             GoTo ExceptionError
         End If
@@ -1241,7 +1219,6 @@ NoFileSelected:
 
         Dim PhysicalAddress As Short
         Dim Index, SubIndex As String
-        Dim ReturnValue As ServerReturnCode
         Dim DataType As DataTypes
         Dim Data As Object
 
@@ -1275,9 +1252,8 @@ NoFileSelected:
         SubIndex = "0"
         DataType = DataTypes.OctetString
         Data = SimpleFileName
-        ReturnValue = CommandHandle.WriteDriveParameter(PhysicalAddress, Index, SubIndex, DataType, Data, 1)
+        ReturnCode = CommandHandle.WriteDriveParameter(PhysicalAddress, Index, SubIndex, DataType, Data, 1)
         SimpleFileName = Data
-        ReturnCode = ReturnValue
 
         If ReturnCode <> ServerReturnCode.ServerOk Then
             GoTo CancelUpload
@@ -1293,9 +1269,8 @@ NoFileSelected:
         SubIndex = "5"
         DataType = DataTypes.Integer16
         Data = FileAlreadyExists
-        ReturnValue = CommandHandle.ReadDriveParameter(PhysicalAddress, Index, SubIndex, DataType, Data, 1)
+        ReturnCode = CommandHandle.ReadDriveParameter(PhysicalAddress, Index, SubIndex, DataType, Data, 1)
         FileAlreadyExists = Data
-        ReturnCode = ReturnValue
         If ReturnCode <> ServerReturnCode.ServerOk Then
             GoTo CancelUpload
         End If
@@ -1351,9 +1326,8 @@ NoFileSelected:
         SubIndex = "0"
         DataType = DataTypes.Unsigned8
         Data = FileData
-        ReturnValue = CommandHandle.WriteDriveParameter(PhysicalAddress, Index, SubIndex, DataType, Data, 1)
+        ReturnCode = CommandHandle.WriteDriveParameter(PhysicalAddress, Index, SubIndex, DataType, Data, 1)
         FileData = Data
-        ReturnCode = ReturnValue
         ' This drops the file buffer once it has been sent.
         ReDim FileData(0)
 
@@ -1371,8 +1345,7 @@ NoFileSelected:
         SubIndex = "3"
         DataType = DataTypes.Integer32
         Data = 0
-        ReturnValue = CommandHandle.WriteDriveParameter(PhysicalAddress, Index, SubIndex, DataType, Data, 1)
-        ReturnCode = ReturnValue
+        ReturnCode = CommandHandle.WriteDriveParameter(PhysicalAddress, Index, SubIndex, DataType, Data, 1)
         If ReturnCode <> ServerReturnCode.ServerOk Then
             GoTo CancelUpload
         End If
@@ -1411,7 +1384,6 @@ CancelUpload:
     Private Sub Btn_FileDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Btn_FileDelete.Click
         Dim PhysicalAddress As Short
         Dim Index, SubIndex As String
-        Dim ReturnValue As ServerReturnCode
         Dim DataType As DataTypes
         Dim Data As Object
 
@@ -1444,9 +1416,8 @@ CancelUpload:
         SubIndex = "0"
         DataType = DataTypes.OctetString
         Data = Txt_FileName.Text
-        ReturnValue = CommandHandle.WriteDriveParameter(PhysicalAddress, Index, SubIndex, DataType, Data, 1)
+        ReturnCode = CommandHandle.WriteDriveParameter(PhysicalAddress, Index, SubIndex, DataType, Data, 1)
         Txt_FileName.Text = Data
-        ReturnCode = ReturnValue
         If ReturnCode <> ServerReturnCode.ServerOk Then
             GoTo ExceptionError
         End If
@@ -1479,7 +1450,6 @@ ExceptionError:
 #Region "Start the server"
 
     Private Sub Btn_StartServer_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Btn_StartServer.Click
-        Dim FieldValue As Object
         Dim MyRegistry As Microsoft.Win32.RegistryKey
         Dim MyProcess As Process
         Dim MyProcesses() As Process ' Control the drive server execution
@@ -1487,10 +1457,8 @@ ExceptionError:
         Try
             MyRegistry = Microsoft.Win32.Registry.Users.OpenSubKey(".Default\Software\DriveServer\Infos")
 
-            FieldValue = MyRegistry.GetValue("DriveServerName")
-            DriveServerNameKey = FieldValue
-            FieldValue = MyRegistry.GetValue("DriveServerPath")
-            DriveServerPathKey = FieldValue
+            DriveServerNameKey = MyRegistry.GetValue("DriveServerName")
+            DriveServerPathKey = MyRegistry.GetValue("DriveServerPath")
 
             ' Start the drive server by controlling its execution
             MyProcesses = Process.GetProcessesByName(DriveServerNameKey)
