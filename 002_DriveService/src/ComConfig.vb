@@ -24,7 +24,7 @@ Public NotInheritable Class ComConfig
     '--------------------------------------------------------------
     '-- Function IsEthercatAutorized
     '-- Retour bool : true si moteur
-    '   Ecocat autorisé dans DriveServer.ini
+    '   EtherCAT autorisé dans DriveServer.ini
     '--------------------------------------------------------------
     Public Function IsEthercatAutorized() As Boolean
         Dim ini As String
@@ -34,14 +34,13 @@ Public NotInheritable Class ComConfig
         ini = AllUsersDataPath & "\DriveStudio\DriveServer\DriveServer.ini"
 
         Try
-            Dim longueur As Integer
             ' A capacity of 50 bounds the value read. A longer value is cut off and then fails the
             ' exact comparison below.
             Dim st As New StringBuilder(50)
 
             ' Key Periph2 of section [Periph]. A missing file, section or key yields the ""
             ' default, so the result is False rather than an error.
-            longueur = GetPrivateProfileString("Periph", "Periph2", "", st, st.Capacity, ini)
+            GetPrivateProfileString("Periph", "Periph2", "", st, st.Capacity, ini)
             affic = st.ToString
             ' The comparison is exact and case-sensitive: "Ethercat" or "ETHERCAT " does not
             ' enable the option.
@@ -68,12 +67,11 @@ Public NotInheritable Class ComConfig
         ini = AllUsersDataPath & "\DriveStudio\DriveServer\DriveServer.ini"
 
         Try
-            Dim longueur As Integer
             Dim st As New StringBuilder(50)
 
             ' Key Periph1 of section [Periph]. As for Periph2, a missing file or key gives "" and
             ' therefore False.
-            longueur = GetPrivateProfileString("Periph", "Periph1", "", st, st.Capacity, ini)
+            GetPrivateProfileString("Periph", "Periph1", "", st, st.Capacity, ini)
             affic = st.ToString
             If affic = "IXXAT" Then
                 Return True
@@ -661,7 +659,7 @@ Public NotInheritable Class ComConfig
     '----------------------------------------------------------------------
     '-- Dessin de la première ligne (pas la bonne)
     '----------------------------------------------------------------------
-    Private Sub CboSelectEthercatType_DrawItem(ByVal sender As Object, ByVal e As System.Windows.Forms.DrawItemEventArgs) Handles CboSelectEthercatConnType.DrawItem
+    Private Sub CboSelectEthercatConnType_DrawItem(ByVal sender As Object, ByVal e As System.Windows.Forms.DrawItemEventArgs) Handles CboSelectEthercatConnType.DrawItem
         Dim myTiptext As String
         Dim myTipTitle As String
 
@@ -723,7 +721,7 @@ Public NotInheritable Class ComConfig
     '----------------------------------------------------------------------
     '-- Methode appellee lors de la fermeture de la liste déroulante
     '----------------------------------------------------------------------
-    Private Sub CboSelectEthercatType_Quit(ByVal sender As Object, ByVal e As System.EventArgs) Handles CboSelectEthercatConnType.DropDownClosed
+    Private Sub CboSelectEthercatConnType_Quit(ByVal sender As Object, ByVal e As System.EventArgs) Handles CboSelectEthercatConnType.DropDownClosed
         '-- Suppression du tooltip
         ttEcType.RemoveAll()
     End Sub
@@ -747,7 +745,6 @@ Public NotInheritable Class ComConfig
             If (e.State And System.Windows.Forms.DrawItemState.Selected) = System.Windows.Forms.DrawItemState.Selected Then
                 '-- Taille de la chaine de caracteres
                 myTiptext = CboSelectEthercatInterface.Items(e.Index).ToString
-                SizeString = New SizeF
                 ' The width is measured before any drawing, to decide between a tip and normal
                 ' drawing.
                 SizeString = MeasureDisplayStr(myTiptext, CboSelectEthercatInterface.Font)
@@ -821,7 +818,7 @@ Public NotInheritable Class ComConfig
         Dim rect As New RectangleF(0, 0, 1000, 1000)
         Dim rng As New CharacterRange(0, BannerText.Length)
         Dim ranges() As CharacterRange = {rng}
-        Dim lastregions(1) As Region
+        Dim lastregions() As Region
 
         fmt.SetMeasurableCharacterRanges(ranges)
         lastregions = objGraphics.MeasureCharacterRanges(BannerText, Font_, rect, fmt)
