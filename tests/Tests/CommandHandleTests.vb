@@ -125,8 +125,7 @@ Public Class CommandHandleTests
         Finally
             DriveConnected = False
         End Try
-        Dim Nodes As String = OnUi(Function() String.Join(" ", Form.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(N) N.Text & "=" & CStr(N.Tag))))
-        Assert.Equal(Expected, Nodes)
+        Assert.Equal(Expected, FileTests.Listed())
         Assert.Equal(If(Failed, {"5F42/3 00-00-00-00"}, {}), Server.Written.ToArray)
     End Sub
 End Class
